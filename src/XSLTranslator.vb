@@ -49,7 +49,8 @@ Public Class XSLTranslator
         Try
 
             inputStream = New MemoryStream(System.Text.Encoding.UTF8.GetBytes(aDocument.InnerXml))
-            Dim reader As XmlReader = New XmlTextReader(inputStream)
+            ' The bytes are UTF-8, whatever encoding the document's declaration names.
+            Dim reader As XmlReader = New XmlTextReader(New StreamReader(inputStream, System.Text.Encoding.UTF8))
             xmlWriter.Formatting = Formatting.Indented
             transform.Load(anXSL)
 

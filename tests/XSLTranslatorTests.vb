@@ -38,6 +38,10 @@ Public Class XSLTranslatorTests
         Dim result As XmlDocument = XSLTranslator.TransormXML(input, WriteStylesheet())
 
         Assert.Equal("<names><n>a</n><n>b</n></names>", result.DocumentElement.OuterXml)
+
+        ' A declared encoding other than UTF-8 keeps the text as it is.
+        input.LoadXml("<?xml version=""1.0"" encoding=""ISO-8859-1""?><list><Name>café</Name></list>")
+        Assert.Equal("<names><n>café</n></names>", XSLTranslator.TransormXML(input, WriteStylesheet()).DocumentElement.OuterXml)
     End Sub
 
     <Fact>
