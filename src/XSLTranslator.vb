@@ -9,7 +9,7 @@ Public Class XSLTranslator
 
     Public Shared Function TransormDataSet(ByVal aDataSet As DataSet, ByVal anXSL As String) As System.Xml.XmlDocument
         Dim transform As New XslCompiledTransform()
-        Dim ouputXml As New XmlDocument()
+        Dim outputXml As New XmlDocument()
         Dim outputStream As New MemoryStream()
         Dim xmlWriter As New XmlTextWriter(outputStream, System.Text.Encoding.UTF8)
         Dim inputStream As MemoryStream = Nothing
@@ -27,8 +27,8 @@ Public Class XSLTranslator
 
             ' Encoding.UTF8 makes the writer emit a byte order mark, which decodes to one leading
             ' character that LoadXml would reject, so the first character is dropped.
-            ouputXml.LoadXml(System.Text.Encoding.UTF8.GetString(outputStream.ToArray()).Substring(1))
-            Return ouputXml
+            outputXml.LoadXml(System.Text.Encoding.UTF8.GetString(outputStream.ToArray()).Substring(1))
+            Return outputXml
         Catch ex As Exception
             Throw ex
         Finally
@@ -42,7 +42,7 @@ Public Class XSLTranslator
 
     Public Shared Function TransormXML(ByVal aDocument As XmlDocument, ByVal anXSL As String) As System.Xml.XmlDocument
         Dim transform As New XslCompiledTransform()
-        Dim ouputXml As New XmlDocument()
+        Dim outputXml As New XmlDocument()
         Dim outputStream As New MemoryStream()
         Dim xmlWriter As New XmlTextWriter(outputStream, System.Text.Encoding.UTF8)
         Dim inputStream As MemoryStream = Nothing
@@ -58,8 +58,8 @@ Public Class XSLTranslator
 
             ' The first character is the byte order mark written through Encoding.UTF8, as in
             ' TransormDataSet.
-            ouputXml.LoadXml(System.Text.Encoding.UTF8.GetString(outputStream.ToArray()).Substring(1))
-            Return ouputXml
+            outputXml.LoadXml(System.Text.Encoding.UTF8.GetString(outputStream.ToArray()).Substring(1))
+            Return outputXml
         Catch ex As Exception
             Throw ex
         Finally
