@@ -34,14 +34,15 @@ Public Class XSLTranslatorTests
     Public Sub TransormXMLRunsTheDocumentThroughTheStylesheet()
         Dim input As New XmlDocument()
         input.LoadXml("<list><Name>a</Name><Name>b</Name></list>")
+        Dim xsl As String = WriteStylesheet()
 
-        Dim result As XmlDocument = XSLTranslator.TransormXML(input, WriteStylesheet())
+        Dim result As XmlDocument = XSLTranslator.TransormXML(input, xsl)
 
         Assert.Equal("<names><n>a</n><n>b</n></names>", result.DocumentElement.OuterXml)
 
         ' A declared encoding other than UTF-8 keeps the text as it is.
         input.LoadXml("<?xml version=""1.0"" encoding=""ISO-8859-1""?><list><Name>café</Name></list>")
-        Assert.Equal("<names><n>café</n></names>", XSLTranslator.TransormXML(input, WriteStylesheet()).DocumentElement.OuterXml)
+        Assert.Equal("<names><n>café</n></names>", XSLTranslator.TransormXML(input, xsl).DocumentElement.OuterXml)
     End Sub
 
     <Fact>
